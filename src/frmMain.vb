@@ -1,0 +1,75 @@
+#Region " Option Statements "
+
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+#End Region
+
+#Region " Imports "
+
+Imports System.Net
+
+#End Region
+
+#Region " Server "
+
+Public Class frmMain
+
+#Region " Control Handlers "
+
+#Region " Form "
+
+    Sub New()
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+    End Sub
+
+#End Region
+
+#End Region
+
+
+    'Open fields.
+    Private WithEvents cSUPServer As New serverUDP
+
+#Region " cSUPServer Events "
+
+    Private Sub cSUPServer_receivedData(ByVal iEndPoint As System.Net.IPEndPoint, ByVal oData() As Byte) Handles cSUPServer.receivedData
+        ' ASCII decoding turns any byte above 127 into a question mark.
+        Dim stData As String = System.Text.Encoding.ASCII.GetString(oData)
+        Me.lbxData.Items.Add(Now.ToShortTimeString & "::" & stData)
+    End Sub
+
+    Private Sub cSUPServer_serverStopped() Handles cSUPServer.serverStopped
+        Me.butListen.Text = "Listen"
+    End Sub
+
+#End Region
+
+#Region " GUI Events "
+
+    Private Sub butListen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butListen.Click
+        ' The caption doubles as the running state; only serverStopped sets it back to Listen.
+        If Me.butListen.Text = "Listen" Then
+            ' CInt throws on non-numeric text, and start throws if the port is taken; either
+            ' way the caption stays Listen.
+            Me.cSUPServer.start(CInt(Me.txtPort.Text))
+            Me.butListen.Text = "Stop"
+        Else
+            Me.cSUPServer.stop()
+        End If
+
+    End Sub
+
+    Private Sub lbxData_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbxData.SelectedIndexChanged
+
+    End Sub
+
+#End Region
+
+End Class
+
+#End Region
