@@ -1,0 +1,177 @@
+#Region " Imports "
+
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports Xunit
+
+#End Region
+
+#Region " Tests "
+
+'/ Drives a shown frmMain as a user would; one class, so the forms never run in parallel.
+Public Class frmMainTests
+    Implements IDisposable
+
+    Private cFrmMain As New frmMain
+
+    Sub New()
+        Me.cFrmMain.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Me.button.Text = "Stop" Then Me.button.PerformClick()
+        Me.cFrmMain.Dispose()
+    End Sub
+
+#Region " Helpers "
+
+    Private ReadOnly Property button() As Button
+        Get
+            Return CType(Me.cFrmMain.Controls("butListen"), Button)
+        End Get
+    End Property
+
+    Private ReadOnly Property list() As ListBox
+        Get
+            Return CType(Me.cFrmMain.Controls("lbxData"), ListBox)
+        End Get
+    End Property
+
+    '/ Types the port and clicks Listen.
+    Private Sub listen(ByVal stPort As String)
+        Me.cFrmMain.Controls("txtPort").Text = stPort
+        Me.button.PerformClick()
+    End Sub
+
+    '/ A port that nothing listens on.
+    Private Shared Function freePort() As Integer
+        Using oClient As New UdpClient(0)
+            Return CType(oClient.Client.LocalEndPoint, IPEndPoint).Port
+        End Using
+    End Function
+
+    '/ Binds a port as another program would: Mono shares a port between its own sockets unless told not to.
+    Private Shared Function exclusiveSocket(ByVal iPort As Integer) As Socket
+        Dim oSocket As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+        oSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, False)
+        oSocket.Bind(New IPEndPoint(IPAddress.Any, iPort))
+        Return oSocket
+    End Function
+
+    Private Shared Sub send(ByVal iPort As Integer, ByVal oData() As Byte)
+        Using oClient As New UdpClient
+            oClient.Send(oData, oData.Length, "127.0.0.1", iPort)
+        End Using
+    End Sub
+
+    '/ The listen thread sets the list and the caption; wait for it.
+    Private Shared Function waitFor(ByVal oCondition As Func(Of Boolean)) As Boolean
+        Dim oDeadline As Date = Now.AddSeconds(5)
+        While Not oCondition() AndAlso Now < oDeadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return oCondition()
+    End Function
+
+#End Region
+
+#Region " Jobs "
+
+    <Fact>
+    Public Sub startShowsPortListenAndEmptyList()
+        Assert.Equal(GetType(frmMain), GetType(frmMain).Assembly.EntryPoint.DeclaringType)
+        Assert.Equal("Protocols - UDP - Server", Me.cFrmMain.Text)
+        Assert.Equal("1001", Me.cFrmMain.Controls("txtPort").Text)
+        Assert.Equal("Listen", Me.button.Text)
+        Assert.Empty(Me.list.Items)
+    End Sub
+
+    <Fact>
+    Public Sub listenShowsEachDatagramAsTimeAndAsciiText()
+        Dim iPort As Integer = freePort()
+        Me.listen(iPort.ToString)
+        Assert.Equal("Stop", Me.button.Text)
+
+        Dim stBefore As String = Now.ToShortTimeString
+        send(iPort, Text.Encoding.ASCII.GetBytes("hello"))
+        send(iPort, New Byte() {104, 200, 105})
+        Assert.True(waitFor(Function() Me.list.Items.Count = 2))
+
+        Dim stTime As String = Me.list.Items(0).ToString.Split(New String() {"::"}, StringSplitOptions.None)(0)
+        Assert.Contains(stTime, {stBefore, Now.ToShortTimeString})
+        Assert.Equal(stTime & "::hello", Me.list.Items(0))
+        Assert.EndsWith("::h?i", Me.list.Items(1).ToString)
+    End Sub
+
+    <Fact>
+    Public Sub stopFreesThePortAndListenWorksAgain()
+        Dim iPort As Integer = freePort()
+        Me.listen(iPort.ToString)
+        Me.button.PerformClick()
+        Assert.True(waitFor(Function() Me.button.Text = "Listen"))
+
+        exclusiveSocket(iPort).Close()
+
+        Me.button.PerformClick()
+        Assert.Equal("Stop", Me.button.Text)
+        send(iPort, Text.Encoding.ASCII.GetBytes("again"))
+        Assert.True(waitFor(Function() Me.list.Items.Count = 1))
+    End Sub
+
+#End Region
+
+#Region " Mistakes "
+
+    <Fact>
+    Public Sub nonNumericPortThrowsAndCaptionStaysListen()
+        Assert.Throws(Of InvalidCastException)(Sub() Me.listen("abc"))
+        Assert.Equal("Listen", Me.button.Text)
+    End Sub
+
+    <Fact>
+    Public Sub portInUseThrowsAndCaptionStaysListen()
+        Using oSocket As Socket = exclusiveSocket(0)
+            Dim iPort As Integer = CType(oSocket.LocalEndPoint, IPEndPoint).Port
+            Assert.Throws(Of SocketException)(Sub() Me.listen(iPort.ToString))
+        End Using
+        Assert.Equal("Listen", Me.button.Text)
+    End Sub
+
+#End Region
+
+#Region " serverUDP "
+
+    <Fact>
+    Public Sub serverRaisesSenderAndBytesThenStopped()
+        Dim oServer As New serverUDP
+        Dim oSender As IPEndPoint = Nothing
+        Dim oData() As Byte = Nothing
+        Dim cBlnStopped As Boolean = False
+        AddHandler oServer.receivedData, Sub(iEndPoint, iData)
+                                             oSender = iEndPoint
+                                             oData = iData
+                                         End Sub
+        AddHandler oServer.serverStopped, Sub() cBlnStopped = True
+
+        Dim iPort As Integer = freePort()
+        oServer.start(iPort)
+        Assert.Equal(iPort, oServer.port)
+
+        Using oClient As New UdpClient(0)
+            oClient.Send(New Byte() {1, 2, 255}, 3, "127.0.0.1", iPort)
+            Assert.True(waitFor(Function() oData IsNot Nothing))
+            Assert.Equal(CType(oClient.Client.LocalEndPoint, IPEndPoint).Port, oSender.Port)
+        End Using
+        Assert.Equal(New Byte() {1, 2, 255}, oData)
+
+        oServer.stop()
+        Assert.True(waitFor(Function() cBlnStopped))
+    End Sub
+
+#End Region
+
+End Class
+
+#End Region
