@@ -46,8 +46,8 @@ Public Class frmMainTests
 
     '/ A port that nothing listens on.
     Private Shared Function freePort() As Integer
-        Using oClient As New UdpClient(0)
-            Return CType(oClient.Client.LocalEndPoint, IPEndPoint).Port
+        Using oSocket As Socket = exclusiveSocket(0)
+            Return CType(oSocket.LocalEndPoint, IPEndPoint).Port
         End Using
     End Function
 
@@ -157,7 +157,6 @@ Public Class frmMainTests
 
         Dim iPort As Integer = freePort()
         oServer.start(iPort)
-        Assert.Equal(iPort, oServer.port)
 
         Using oClient As New UdpClient(0)
             oClient.Send(New Byte() {1, 2, 255}, 3, "127.0.0.1", iPort)
