@@ -148,12 +148,12 @@ Public Class frmMainTests
         Dim oServer As New serverUDP
         Dim oSender As IPEndPoint = Nothing
         Dim oData() As Byte = Nothing
-        Dim cBlnStopped As Boolean = False
+        Dim blnStopped As Boolean = False
         AddHandler oServer.receivedData, Sub(iEndPoint, iData)
                                              oSender = iEndPoint
                                              oData = iData
                                          End Sub
-        AddHandler oServer.serverStopped, Sub() cBlnStopped = True
+        AddHandler oServer.serverStopped, Sub() blnStopped = True
 
         Dim iPort As Integer = freePort()
         oServer.start(iPort)
@@ -166,7 +166,7 @@ Public Class frmMainTests
         Assert.Equal(New Byte() {1, 2, 255}, oData)
 
         oServer.stop()
-        Assert.True(waitFor(Function() cBlnStopped))
+        Assert.True(waitFor(Function() blnStopped))
     End Sub
 
 #End Region
