@@ -40,11 +40,12 @@ Public Class frmMain
     Private Sub cSUPServer_receivedData(ByVal iEndPoint As System.Net.IPEndPoint, ByVal oData() As Byte) Handles cSUPServer.receivedData
         ' ASCII decoding turns any byte above 127 into a question mark.
         Dim stData As String = System.Text.Encoding.ASCII.GetString(oData)
-        Me.lbxData.Items.Add(Now.ToShortTimeString & "::" & stData)
+        '/ The event comes on the listen thread; the form's own thread changes the list.
+        Me.Invoke(New MethodInvoker(Sub() Me.lbxData.Items.Add(Now.ToShortTimeString & "::" & stData)))
     End Sub
 
     Private Sub cSUPServer_serverStopped() Handles cSUPServer.serverStopped
-        Me.butListen.Text = "Listen"
+        Me.Invoke(New MethodInvoker(Sub() Me.butListen.Text = "Listen"))
     End Sub
 
 #End Region
@@ -55,9 +56,13 @@ Public Class frmMain
         ' The caption doubles as the running state; only serverStopped sets it back to Listen.
         If Me.butListen.Text = "Listen" Then
             ' CInt throws on non-numeric text, and start throws if the port is taken; either
-            ' way the caption stays Listen.
-            Me.cSUPServer.start(CInt(Me.txtPort.Text))
-            Me.butListen.Text = "Stop"
+            ' way the caption stays Listen and a message box tells why.
+            Try
+                Me.cSUPServer.start(CInt(Me.txtPort.Text))
+                Me.butListen.Text = "Stop"
+            Catch oException As Exception
+                MessageBox.Show(oException.Message, Me.Text)
+            End Try
         Else
             Me.cSUPServer.stop()
         End If

@@ -68,6 +68,9 @@ Public Class serverUDP
 
         Finally
 
+            '/ Frees the port however the loop ended; closing twice does no harm.
+            Me.cUdpServer.Close()
+
             'Raise event for subclassers.
             RaiseEvent serverStopped()
 

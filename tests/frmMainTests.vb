@@ -21,6 +21,7 @@ Public Class frmMainTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Me.button.Text = "Stop" Then Me.button.PerformClick()
+        waitFor(Function() Me.button.Text = "Listen")
         Me.cFrmMain.Dispose()
     End Sub
 
@@ -43,6 +44,21 @@ Public Class frmMainTests
         Me.cFrmMain.Controls("txtPort").Text = stPort
         Me.button.PerformClick()
     End Sub
+
+    '/ Clicks Listen and closes the message box it shows; returns whether one was shown.
+    Private Function listenShowsMessage(ByVal stPort As String) As Boolean
+        Dim blnShown As Boolean = False
+        Using oTimer As New Timer With {.Interval = 100}
+            AddHandler oTimer.Tick, Sub()
+                                        For Each oForm As Form In Application.OpenForms.Cast(Of Form).ToList
+                                            If oForm IsNot Me.cFrmMain Then blnShown = True : oForm.Close()
+                                        Next
+                                    End Sub
+            oTimer.Start()
+            Me.listen(stPort)
+        End Using
+        Return blnShown
+    End Function
 
     '/ A port that nothing listens on.
     Private Shared Function freePort() As Integer
@@ -90,6 +106,8 @@ Public Class frmMainTests
 
     <Fact>
     Public Sub listenShowsEachDatagramAsTimeAndAsciiText()
+        '/ Makes a change from the listen thread throw, as it may on Windows.
+        Control.CheckForIllegalCrossThreadCalls = True
         Dim iPort As Integer = freePort()
         Me.listen(iPort.ToString)
         Assert.Equal("Stop", Me.button.Text)
@@ -125,16 +143,16 @@ Public Class frmMainTests
 #Region " Mistakes "
 
     <Fact>
-    Public Sub nonNumericPortThrowsAndCaptionStaysListen()
-        Assert.Throws(Of InvalidCastException)(Sub() Me.listen("abc"))
+    Public Sub nonNumericPortShowsMessageAndCaptionStaysListen()
+        Assert.True(Me.listenShowsMessage("abc"))
         Assert.Equal("Listen", Me.button.Text)
     End Sub
 
     <Fact>
-    Public Sub portInUseThrowsAndCaptionStaysListen()
+    Public Sub portInUseShowsMessageAndCaptionStaysListen()
         Using oSocket As Socket = exclusiveSocket(0)
             Dim iPort As Integer = CType(oSocket.LocalEndPoint, IPEndPoint).Port
-            Assert.Throws(Of SocketException)(Sub() Me.listen(iPort.ToString))
+            Assert.True(Me.listenShowsMessage(iPort.ToString))
         End Using
         Assert.Equal("Listen", Me.button.Text)
     End Sub
