@@ -33,18 +33,18 @@ Public Class frmMain
 
 
     'Open fields.
-    Private WithEvents cSUPServer As New serverUDP
+    Private WithEvents cUDPServer As New serverUDP
 
-#Region " cSUPServer Events "
+#Region " cUDPServer Events "
 
-    Private Sub cSUPServer_receivedData(ByVal iEndPoint As System.Net.IPEndPoint, ByVal oData() As Byte) Handles cSUPServer.receivedData
+    Private Sub cUDPServer_receivedData(ByVal iEndPoint As System.Net.IPEndPoint, ByVal oData() As Byte) Handles cUDPServer.receivedData
         ' ASCII decoding turns any byte above 127 into a question mark.
         Dim stData As String = System.Text.Encoding.ASCII.GetString(oData)
         '/ The event comes on the listen thread; the form's own thread changes the list.
         Me.Invoke(New MethodInvoker(Sub() Me.lbxData.Items.Add(Now.ToShortTimeString & "::" & stData)))
     End Sub
 
-    Private Sub cSUPServer_serverStopped() Handles cSUPServer.serverStopped
+    Private Sub cUDPServer_serverStopped() Handles cUDPServer.serverStopped
         Me.Invoke(New MethodInvoker(Sub() Me.butListen.Text = "Listen"))
     End Sub
 
@@ -58,13 +58,13 @@ Public Class frmMain
             ' CInt throws on non-numeric text, and start throws if the port is taken; either
             ' way the caption stays Listen and a message box tells why.
             Try
-                Me.cSUPServer.start(CInt(Me.txtPort.Text))
+                Me.cUDPServer.start(CInt(Me.txtPort.Text))
                 Me.butListen.Text = "Stop"
             Catch oException As Exception
                 MessageBox.Show(oException.Message, Me.Text)
             End Try
         Else
-            Me.cSUPServer.stop()
+            Me.cUDPServer.stop()
         End If
 
     End Sub
