@@ -93,7 +93,7 @@ Public Class frmMainTests
 
 #End Region
 
-#Region " Jobs "
+#Region " Window "
 
     <Fact>
     Public Sub startShowsPortListenAndEmptyList()
